@@ -209,11 +209,11 @@ Public Class clsReadXML
             ' from the child of that name under "porn". Every included list is prefixed with "^".
             xmlNode = xml.SearchForTag(xmlNode, "config")
             xmlNode = xml.SearchForTag(xmlNode, "active")
-            strRead1 = xmlNode.GetChildContent("Other")
+            strRead1 = xmlNode.GetChildContent("other")
             If strRead1 = "1" Then
                 xmlNode = xml.SearchForTag(xmlNode, "config")
                 xmlNode = xml.SearchForTag(xmlNode, "porn")
-                strReadPorn = strReadPorn & "^" & xmlNode.GetChildContent("Other")
+                strReadPorn = strReadPorn & "^" & xmlNode.GetChildContent("other")
             End If
 
             xmlNode = xml.SearchForTag(xmlNode, "config")
@@ -561,7 +561,7 @@ Public Class clsReadXML
         ' The tree is compressed again before saving, so the file stays in the form the readers
         ' expand with UnzipTree.
         xml.ZipTree()
-        If ReadData("application", "version") = "E" And QueryValue("mode") = "C" Then
+        If QueryValue("version") = "E" And QueryValue("mode") = "C" Then
             xml.SaveXml(GlobalSettings.clientxml)
         Else
             xml.SaveXml(GlobalSettings.homeloc)
