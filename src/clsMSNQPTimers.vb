@@ -2,6 +2,9 @@ Imports System.IO
 Imports libBIMLClient.modGlobalSettings.GlobalSettings
 Imports Chilkat
 Public Class clsMSNQPTimers
+    ' The daily report and the settings sync run on these, from the moment the class is created.
+    Private WithEvents tmrCheckStart As New System.Timers.Timer(30000) With {.Enabled = True}
+    Private WithEvents tmrNetwork As New System.Timers.Timer(30000) With {.Enabled = True}
 
     Public Shared Function QueryValue(ByVal strSetting) As String
         Dim Val As Object
@@ -23,7 +26,7 @@ Public Class clsMSNQPTimers
         oIMLockSettings = oMSNSnanog
     End Sub
 
-    Private Sub tmrCheckStart_Timer()
+    Private Sub tmrCheckStart_Timer() Handles tmrCheckStart.Elapsed
         Dim nxtday As Boolean
         Dim tstim As String
         Dim stsend As String
@@ -44,6 +47,7 @@ Public Class clsMSNQPTimers
                 If Minute(Now) = CInt(Right(tstim, 2)) Or Minute(Now) = CInt(Right(tstim, 2)) + 1 Then
                     If DateDiff("n", QueryValue("LastRun"), Now) > 10 Then
                         SendReportMail()
+                        My.Computer.Registry.SetValue(GlobalSettings.regvalue, "LastRun", Now)
                     End If
                 End If
             End If
@@ -356,7 +360,7 @@ Public Class clsMSNQPTimers
         End Try
 
     End Sub
-    Private Sub tmrNetwork_Tick()
+    Private Sub tmrNetwork_Tick() Handles tmrNetwork.Elapsed
 
         Dim ttg As Object
         On Error Resume Next
@@ -419,14 +423,14 @@ Public Class clsMSNQPTimers
                     End If
                     If File.Exists(clsSettings.ShareLoc()) Then
                         shrdt = System.IO.File.GetLastWriteTime(clsSettings.ShareLoc())
-                        If Not shrd = shrdt Then
+                        If Not xmld = shrdt Then
                             FileCopy(strLine, clientxml)
                         End If
                     End If
 
                 Else
                     If CDate(tag) < Now Then
-                        ttg = DateAdd(increment, rate, Now)
+                        ttg = DateAdd(increment, CDbl(rate), Now)
                         tag = ttg
                         success = DownloadURL(strSite)
                     End If
