@@ -1,11 +1,6 @@
 ' Stand-in for the Chilkat component (XML, HTTP and mail), which no package registry serves. It
 ' holds only the members that libBIMLClient calls, written from those callers: Xml on System.Xml,
 ' Http on System.Net, MailMan and Email on System.Net.Mail. UnlockComponent refuses every code.
-Imports System.IO
-Imports System.IO.Compression
-Imports System.Net
-Imports System.Net.Mail
-Imports System.Xml
 
 Namespace Chilkat
 

@@ -1,8 +1,3 @@
-Imports System.Collections.Concurrent
-Imports System.Net
-Imports System.Net.Sockets
-Imports MimeKit
-
 ''' <summary>
 ''' A local SMTP listener on 127.0.0.1 that answers every command with success and keeps each
 ''' mail it takes.

@@ -1,6 +1,3 @@
-Imports System.IO.Compression
-Imports MimeKit
-
 Public Class TimersTests
 
     Private Shared Function MailSettings(ByVal intPort As Integer, ByVal strEmailReports As String) As String
