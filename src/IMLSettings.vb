@@ -36,7 +36,7 @@ Public Class clsReadXML
         Dim strRead As String
         strRead = ""
         Dim strLang As String
-        strLang = QueryValue("lan")
+        strLang = CheckLanguage()
         Dim oIMLockSettings As New clsIMLockSettings
         Try
             ' Registry version "E" with mode "C" selects the client file; any other pair,
@@ -123,7 +123,7 @@ Public Class clsReadXML
                         ' Names without ".exe" get it appended, so "notepad" becomes
                         ' "notepad.exe". Program entries are lowercased; web entries keep their
                         ' case.
-                        If InStr(strInstruct, ".exe") < 1 Then strInstruct = strInstruct & ".exe"
+                        If InStr(LCase(strInstruct), ".exe") < 1 Then strInstruct = strInstruct & ".exe"
 
                         If oIMLockSettings.EXEBlockString = "" Then
                             oIMLockSettings.EXEBlockString = LCase(strInstruct)
@@ -177,7 +177,12 @@ Public Class clsReadXML
 
             xmlNode = xml.SearchForTag(xmlNode, "config")
             xmlNode = xml.SearchForTag(xmlNode, "application")
-            oIMLockSettings.EXEBlockString = xmlNode.GetChildContent("PTB")
+            ' The PTB programs are added after the blockitem programs, under the same "^" rule.
+            If oIMLockSettings.EXEBlockString = "" Then
+                oIMLockSettings.EXEBlockString = xmlNode.GetChildContent("PTB")
+            ElseIf xmlNode.GetChildContent("PTB") <> "" Then
+                oIMLockSettings.EXEBlockString = oIMLockSettings.EXEBlockString & "^" & xmlNode.GetChildContent("PTB")
+            End If
             oIMLockSettings.strAdHocURL = xmlNode.GetChildContent("WTB")
             oIMLockSettings.strNotify = xmlNode.GetChildContent("notify")
 

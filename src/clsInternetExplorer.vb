@@ -29,27 +29,33 @@ Public Class clsInternetExplorer
             ' ShellWindows also lists other shell windows, so only those whose executable path
             ' contains iexplore.exe are checked, compared in lower case.
             For Each ein As SHDocVw.InternetExplorer In wshZ
-                If InStr(LCase(ein.FullName), "iexplore.exe") > 0 Then
-                    ' The shared settings object is overwritten for each window so the blocker,
-                    ' the log and the notification see the current page. After the loop it holds
-                    ' the last window's values.
-                    oIMLockSettings.windowtitle = ein.LocationName
-                    oIMLockSettings.URL = ein.LocationURL
-                    If clsIMLBlocker.BlockIMURLS(oIMLockSettings, "Internet Explorer") Then
-                        ' An empty RedirectURL falls back to the default notice page.
-                        If oIMLockSettings.RedirectURL <> "" Then
-                            ein.Navigate(oIMLockSettings.RedirectURL)
-                        Else
-                            ein.Navigate("http://www.redirect-notice.example")
+                Try
+                    If InStr(LCase(ein.FullName), "iexplore.exe") > 0 Then
+                        ' The shared settings object is overwritten for each window so the blocker,
+                        ' the log and the notification see the current page. After the loop it holds
+                        ' the last window's values.
+                        oIMLockSettings.windowtitle = ein.LocationName
+                        oIMLockSettings.URL = ein.LocationURL
+                        If clsIMLBlocker.BlockIMURLS(oIMLockSettings, "Internet Explorer") Then
+                            ' An empty RedirectURL falls back to the default notice page.
+                            If oIMLockSettings.RedirectURL <> "" Then
+                                ein.Navigate(oIMLockSettings.RedirectURL)
+                            Else
+                                ein.Navigate("http://www.redirect-notice.example")
+                            End If
+                            clsLogging.LogBlocking2(oIMLockSettings.windowtitle & ", " & oIMLockSettings.URL & ",Internet Explorer", oIMLockSettings)
+                            clsIMLBlocker.ShowNotification(oIMLockSettings)
                         End If
-                        clsLogging.LogBlocking2(oIMLockSettings.windowtitle & ", " & oIMLockSettings.URL & ",Internet Explorer", oIMLockSettings)
-                        clsIMLBlocker.ShowNotification(oIMLockSettings)
                     End If
-                End If
+                Catch ex As Exception
+                    ' A window that fails, such as one closed during the loop, is logged and skipped,
+                    ' so the other windows are still checked.
+                    clsLogging.ErrorLog("Internet Explorer " & ex.Message, oIMLockSettings)
+                End Try
             Next
 
         Catch ex As Exception
-            ' Any error ends the loop, so the remaining windows go unchecked on this call. The
+            ' An error outside a single window, such as failing to list them, ends this call. The
             ' message box is modal, so the log is written only after it is dismissed.
             MsgBox(ex.Message)
             clsLogging.ErrorLog("Internet Explorer " & ex.Message, oIMLockSettings)

@@ -26,7 +26,7 @@ Public Class ReadXMLTests
         Dim oSettings As clsIMLockSettings = clsReadXML.GetEXEBlockString()
         Assert.Equal("Chat^cmd^poker", oSettings.TITLEBlockString)
         Assert.Equal("Games.example^poker", oSettings.URLBlockString)
-        Assert.Equal("zzzzzzzz^regedit.exe^taskmgr.exe", oSettings.EXEBlockString)
+        Assert.Equal("notepad.exe^regedit.exe^taskmgr.exe", oSettings.EXEBlockString)
         Assert.Equal("ads.example", oSettings.strAdHocURL)
         Assert.Equal("^xxx^adult", oSettings.strPorn)
         Assert.Equal({"http://notice.example", "1", "1", "1", "0", "0", "school", "reports", "csv", "one", "two", "three"},
@@ -41,7 +41,7 @@ Public Class ReadXMLTests
         clsReadXML.WriteData("application", "PTB", "Game.exe")
         Assert.DoesNotContain("<application>", File.ReadAllText(GlobalSettings.homeloc))
         oSettings = clsReadXML.GetEXEBlockString()
-        Assert.Equal("Game.exe^regedit.exe^taskmgr.exe", oSettings.EXEBlockString)
+        Assert.Equal("notepad.exe^Game.exe^regedit.exe^taskmgr.exe", oSettings.EXEBlockString)
         Assert.Equal("Chat^cmd^poker", oSettings.TITLEBlockString)
         Assert.Equal("^xxx^adult", oSettings.strPorn)
     End Sub
