@@ -23,25 +23,25 @@ Public Class clsInternetExplorer
     Public Shared Sub getAllRunningIEURLs(ByVal oIMLockSettings As clsIMLockSettings)
         Try
             ' read all intenet explorer urls and extract IM Servicename
-            Dim ShellWindowIID As New Guid("9BA05972-F6A8-11CF-A442-00A0C90A8F39")
-            Dim shZ_type As Type = Type.GetTypeFromCLSID(ShellWindowIID)
-            Dim wshZ As SHDocVw.ShellWindows = Activator.CreateInstance(shZ_type)
+            Dim ShellWindowsCLSID As New Guid("9BA05972-F6A8-11CF-A442-00A0C90A8F39")
+            Dim shellType As Type = Type.GetTypeFromCLSID(ShellWindowsCLSID)
+            Dim shellWindows As SHDocVw.ShellWindows = Activator.CreateInstance(shellType)
             ' ShellWindows also lists other shell windows, so only those whose executable path
             ' contains iexplore.exe are checked, compared in lower case.
-            For Each ein As SHDocVw.InternetExplorer In wshZ
+            For Each ieWindow As SHDocVw.InternetExplorer In shellWindows
                 Try
-                    If InStr(LCase(ein.FullName), "iexplore.exe") > 0 Then
+                    If InStr(LCase(ieWindow.FullName), "iexplore.exe") > 0 Then
                         ' The shared settings object is overwritten for each window so the blocker,
                         ' the log and the notification see the current page. After the loop it holds
                         ' the last window's values.
-                        oIMLockSettings.windowtitle = ein.LocationName
-                        oIMLockSettings.URL = ein.LocationURL
+                        oIMLockSettings.windowtitle = ieWindow.LocationName
+                        oIMLockSettings.URL = ieWindow.LocationURL
                         If clsIMLBlocker.BlockIMURLS(oIMLockSettings, "Internet Explorer") Then
                             ' An empty RedirectURL falls back to the default notice page.
                             If oIMLockSettings.RedirectURL <> "" Then
-                                ein.Navigate(oIMLockSettings.RedirectURL)
+                                ieWindow.Navigate(oIMLockSettings.RedirectURL)
                             Else
-                                ein.Navigate("http://www.redirect-notice.example")
+                                ieWindow.Navigate("http://www.redirect-notice.example")
                             End If
                             clsLogging.LogBlocking2(oIMLockSettings.windowtitle & ", " & oIMLockSettings.URL & ",Internet Explorer", oIMLockSettings)
                             clsIMLBlocker.ShowNotification(oIMLockSettings)
@@ -80,12 +80,12 @@ Public Class clsInternetExplorer
     Public Shared Sub TestMe()
         Try
             ' read all intenet explorer urls and extract IM Servicename
-            Dim ShellWindowIID As New Guid("9BA05972-F6A8-11CF-A442-00A0C90A8F39")
-            Dim shZ_type As Type = Type.GetTypeFromCLSID(ShellWindowIID)
-            Dim wshZ As SHDocVw.ShellWindows = Activator.CreateInstance(shZ_type)
-            For Each ein As SHDocVw.InternetExplorer In wshZ
-                If InStr(LCase(ein.FullName), "iexplore.exe") > 0 Then
-                    MsgBox(InStr(LCase(ein.FullName), "iexplore.exe"))
+            Dim ShellWindowsCLSID As New Guid("9BA05972-F6A8-11CF-A442-00A0C90A8F39")
+            Dim shellType As Type = Type.GetTypeFromCLSID(ShellWindowsCLSID)
+            Dim shellWindows As SHDocVw.ShellWindows = Activator.CreateInstance(shellType)
+            For Each ieWindow As SHDocVw.InternetExplorer In shellWindows
+                If InStr(LCase(ieWindow.FullName), "iexplore.exe") > 0 Then
+                    MsgBox(InStr(LCase(ieWindow.FullName), "iexplore.exe"))
                 End If
             Next
 
