@@ -33,8 +33,6 @@ Public Class clsReadXML
     Public Shared Function GetEXEBlockString() As clsIMLockSettings
         Dim xmlNode As Chilkat.Xml = Nothing
         Dim xml As New Chilkat.Xml
-        Dim strRead As String
-        strRead = ""
         Dim strLang As String
         strLang = CheckLanguage()
         Dim oIMLockSettings As New clsIMLockSettings
@@ -101,22 +99,22 @@ Public Class clsReadXML
             xmlNode = xml.SearchForTag(xmlNode, "blocknodes")
             xmlNode = xmlNode.FindChild("blockitem")
 
-            Dim strFinaltype As String
-            Dim strFinalCheck As String
+            Dim strType As String
+            Dim strBlocked As String
             Dim strInstruct As String
             ' Walks the blockitem siblings in order. Each item needs "type", "blocked" and
             ' "instructions" children. If one is missing, FindChild returns Nothing and the next
             ' .Content throws. The Catch below then returns the lists built so far.
             Do Until xmlNode Is Nothing
                 xmlNode = xmlNode.FindChild("type")
-                strFinaltype = xmlNode.Content
+                strType = xmlNode.Content
                 ' Type is trimmed, so surrounding whitespace is tolerated. "blocked" must be
                 ' exactly "1".
-                If Trim(strFinaltype) = "exe" Then
+                If Trim(strType) = "exe" Then
                     xmlNode = xmlNode.GetParent
                     xmlNode = xmlNode.FindChild("blocked")
-                    strFinalCheck = xmlNode.Content
-                    If strFinalCheck = "1" Then
+                    strBlocked = xmlNode.Content
+                    If strBlocked = "1" Then
                         xmlNode = xmlNode.GetParent
                         xmlNode = xmlNode.FindChild("instructions")
                         strInstruct = xmlNode.Content
@@ -131,11 +129,11 @@ Public Class clsReadXML
                             oIMLockSettings.EXEBlockString = oIMLockSettings.EXEBlockString & "^" & LCase(strInstruct)
                         End If
                     End If
-                ElseIf Trim(strFinaltype) = "web" Then
+                ElseIf Trim(strType) = "web" Then
                     xmlNode = xmlNode.GetParent
                     xmlNode = xmlNode.FindChild("blocked")
-                    strFinalCheck = xmlNode.Content
-                    If strFinalCheck = "1" Then
+                    strBlocked = xmlNode.Content
+                    If strBlocked = "1" Then
                         xmlNode = xmlNode.GetParent
                         xmlNode = xmlNode.FindChild("instructions")
 
@@ -146,11 +144,11 @@ Public Class clsReadXML
                         End If
                     End If
 
-                ElseIf Trim(strFinaltype) = "both" Then
+                ElseIf Trim(strType) = "both" Then
                     xmlNode = xmlNode.GetParent
                     xmlNode = xmlNode.FindChild("blocked")
-                    strFinalCheck = xmlNode.Content
-                    If strFinalCheck = "1" Then
+                    strBlocked = xmlNode.Content
+                    If strBlocked = "1" Then
                         xmlNode = xmlNode.GetParent
                         xmlNode = xmlNode.FindChild("instructions")
                         If oIMLockSettings.URLBlockString = "" Then
@@ -206,16 +204,16 @@ Public Class clsReadXML
             oIMLockSettings.gLogpath = xmlNode.GetChildContent("directory")
             oIMLockSettings.gReportFormat = xmlNode.GetChildContent("format")
 
-            Dim strRead1 As String
+            Dim strActive As String
             Dim strReadPorn As String
-            strRead1 = ""
+            strActive = ""
             strReadPorn = ""
             ' Each language is gated by a flag of the same name under "active". Its keywords come
             ' from the child of that name under "porn". Every included list is prefixed with "^".
             xmlNode = xml.SearchForTag(xmlNode, "config")
             xmlNode = xml.SearchForTag(xmlNode, "active")
-            strRead1 = xmlNode.GetChildContent("other")
-            If strRead1 = "1" Then
+            strActive = xmlNode.GetChildContent("other")
+            If strActive = "1" Then
                 xmlNode = xml.SearchForTag(xmlNode, "config")
                 xmlNode = xml.SearchForTag(xmlNode, "porn")
                 strReadPorn = strReadPorn & "^" & xmlNode.GetChildContent("other")
@@ -223,8 +221,8 @@ Public Class clsReadXML
 
             xmlNode = xml.SearchForTag(xmlNode, "config")
             xmlNode = xml.SearchForTag(xmlNode, "active")
-            strRead1 = xmlNode.GetChildContent("english")
-            If strRead1 = "1" Then
+            strActive = xmlNode.GetChildContent("english")
+            If strActive = "1" Then
                 xmlNode = xml.SearchForTag(xmlNode, "config")
                 xmlNode = xml.SearchForTag(xmlNode, "porn")
                 strReadPorn = strReadPorn & "^" & xmlNode.GetChildContent("english")
@@ -232,8 +230,8 @@ Public Class clsReadXML
 
             xmlNode = xml.SearchForTag(xmlNode, "config")
             xmlNode = xml.SearchForTag(xmlNode, "active")
-            strRead1 = xmlNode.GetChildContent("spanish")
-            If strRead1 = "1" Then
+            strActive = xmlNode.GetChildContent("spanish")
+            If strActive = "1" Then
                 xmlNode = xml.SearchForTag(xmlNode, "config")
                 xmlNode = xml.SearchForTag(xmlNode, "porn")
                 strReadPorn = strReadPorn & "^" & xmlNode.GetChildContent("spanish")
@@ -241,8 +239,8 @@ Public Class clsReadXML
 
             xmlNode = xml.SearchForTag(xmlNode, "config")
             xmlNode = xml.SearchForTag(xmlNode, "active")
-            strRead1 = xmlNode.GetChildContent("portuguese")
-            If strRead1 = "1" Then
+            strActive = xmlNode.GetChildContent("portuguese")
+            If strActive = "1" Then
 
                 xmlNode = xml.SearchForTag(xmlNode, "config")
                 xmlNode = xml.SearchForTag(xmlNode, "porn")
@@ -251,8 +249,8 @@ Public Class clsReadXML
 
             xmlNode = xml.SearchForTag(xmlNode, "config")
             xmlNode = xml.SearchForTag(xmlNode, "active")
-            strRead1 = xmlNode.GetChildContent("italian")
-            If strRead1 = "1" Then
+            strActive = xmlNode.GetChildContent("italian")
+            If strActive = "1" Then
                 xmlNode = xml.SearchForTag(xmlNode, "config")
                 xmlNode = xml.SearchForTag(xmlNode, "porn")
                 strReadPorn = strReadPorn & "^" & xmlNode.GetChildContent("italian")
@@ -260,8 +258,8 @@ Public Class clsReadXML
 
             xmlNode = xml.SearchForTag(xmlNode, "config")
             xmlNode = xml.SearchForTag(xmlNode, "active")
-            strRead1 = xmlNode.GetChildContent("french")
-            If strRead1 = "1" Then
+            strActive = xmlNode.GetChildContent("french")
+            If strActive = "1" Then
                 xmlNode = xml.SearchForTag(xmlNode, "config")
                 xmlNode = xml.SearchForTag(xmlNode, "porn")
                 strReadPorn = strReadPorn & "^" & xmlNode.GetChildContent("french")
@@ -269,8 +267,8 @@ Public Class clsReadXML
 
             xmlNode = xml.SearchForTag(xmlNode, "config")
             xmlNode = xml.SearchForTag(xmlNode, "active")
-            strRead1 = xmlNode.GetChildContent("greek")
-            If strRead1 = "1" Then
+            strActive = xmlNode.GetChildContent("greek")
+            If strActive = "1" Then
                 xmlNode = xml.SearchForTag(xmlNode, "config")
                 xmlNode = xml.SearchForTag(xmlNode, "porn")
                 strReadPorn = strReadPorn & "^" & xmlNode.GetChildContent("greek")
@@ -278,8 +276,8 @@ Public Class clsReadXML
 
             xmlNode = xml.SearchForTag(xmlNode, "config")
             xmlNode = xml.SearchForTag(xmlNode, "active")
-            strRead1 = xmlNode.GetChildContent("german")
-            If strRead1 = "1" Then
+            strActive = xmlNode.GetChildContent("german")
+            If strActive = "1" Then
                 xmlNode = xml.SearchForTag(xmlNode, "config")
                 xmlNode = xml.SearchForTag(xmlNode, "porn")
                 strReadPorn = strReadPorn & "^" & xmlNode.GetChildContent("german")
@@ -287,8 +285,8 @@ Public Class clsReadXML
 
             xmlNode = xml.SearchForTag(xmlNode, "config")
             xmlNode = xml.SearchForTag(xmlNode, "active")
-            strRead1 = xmlNode.GetChildContent("chinese")
-            If strRead1 = "1" Then
+            strActive = xmlNode.GetChildContent("chinese")
+            If strActive = "1" Then
                 xmlNode = xml.SearchForTag(xmlNode, "config")
                 xmlNode = xml.SearchForTag(xmlNode, "porn")
                 strReadPorn = strReadPorn & "^" & xmlNode.GetChildContent("chinese")
@@ -296,8 +294,8 @@ Public Class clsReadXML
 
             xmlNode = xml.SearchForTag(xmlNode, "config")
             xmlNode = xml.SearchForTag(xmlNode, "active")
-            strRead1 = xmlNode.GetChildContent("japanese")
-            If strRead1 = "1" Then
+            strActive = xmlNode.GetChildContent("japanese")
+            If strActive = "1" Then
                 xmlNode = xml.SearchForTag(xmlNode, "config")
                 xmlNode = xml.SearchForTag(xmlNode, "porn")
                 strReadPorn = strReadPorn & "^" & xmlNode.GetChildContent("japanese")
@@ -305,8 +303,8 @@ Public Class clsReadXML
 
             xmlNode = xml.SearchForTag(xmlNode, "config")
             xmlNode = xml.SearchForTag(xmlNode, "active")
-            strRead1 = xmlNode.GetChildContent("turkish")
-            If strRead1 = "1" Then
+            strActive = xmlNode.GetChildContent("turkish")
+            If strActive = "1" Then
                 xmlNode = xml.SearchForTag(xmlNode, "config")
                 xmlNode = xml.SearchForTag(xmlNode, "porn")
                 strReadPorn = strReadPorn & "^" & xmlNode.GetChildContent("turkish")
@@ -314,8 +312,8 @@ Public Class clsReadXML
 
             xmlNode = xml.SearchForTag(xmlNode, "config")
             xmlNode = xml.SearchForTag(xmlNode, "active")
-            strRead1 = xmlNode.GetChildContent("korean")
-            If strRead1 = "1" Then
+            strActive = xmlNode.GetChildContent("korean")
+            If strActive = "1" Then
                 xmlNode = xml.SearchForTag(xmlNode, "config")
                 xmlNode = xml.SearchForTag(xmlNode, "porn")
                 strReadPorn = strReadPorn & "^" & xmlNode.GetChildContent("korean")
@@ -323,8 +321,8 @@ Public Class clsReadXML
 
             xmlNode = xml.SearchForTag(xmlNode, "config")
             xmlNode = xml.SearchForTag(xmlNode, "active")
-            strRead1 = xmlNode.GetChildContent("arabic")
-            If strRead1 = "1" Then
+            strActive = xmlNode.GetChildContent("arabic")
+            If strActive = "1" Then
                 xmlNode = xml.SearchForTag(xmlNode, "config")
                 xmlNode = xml.SearchForTag(xmlNode, "porn")
                 strReadPorn = strReadPorn & "^" & xmlNode.GetChildContent("arabic")
@@ -336,19 +334,19 @@ Public Class clsReadXML
             ' value rather than replacing it.
             GetWindowsSytemBlocking(oIMLockSettings)
 
-            Dim strRead2 As String
-            strRead2 = ""
+            Dim strFlag As String
+            strFlag = ""
             xmlNode = xml.SearchForTag(xmlNode, "config")
             xmlNode = xml.SearchForTag(xmlNode, "reports")
-            strRead2 = xmlNode.GetChildContent("logblocking")
+            strFlag = xmlNode.GetChildContent("logblocking")
             ' Only the exact text "1" turns a report on; an empty or missing value means off.
-            If strRead2 = "1" Then
+            If strFlag = "1" Then
                 oIMLockSettings.gBlockReportEnabled = True
             Else
                 oIMLockSettings.gBlockReportEnabled = False
             End If
-            strRead2 = xmlNode.GetChildContent("logwebtitles")
-            If strRead2 = "1" Then
+            strFlag = xmlNode.GetChildContent("logwebtitles")
+            If strFlag = "1" Then
                 oIMLockSettings.gWebReportEnabled = True
             Else
                 oIMLockSettings.gWebReportEnabled = False
@@ -356,8 +354,8 @@ Public Class clsReadXML
 
             xmlNode = xml.SearchForTag(xmlNode, "config")
             xmlNode = xml.SearchForTag(xmlNode, "donotblock")
-            strRead2 = xmlNode.GetChildContent("blockallother")
-            If strRead2 = "1" Then
+            strFlag = xmlNode.GetChildContent("blockallother")
+            If strFlag = "1" Then
                 oIMLockSettings.gBlockAllOthers = True
             Else
                 oIMLockSettings.gBlockAllOthers = False
@@ -392,73 +390,73 @@ Public Class clsReadXML
         On Error Resume Next
         Dim strReadPorn As String
         strReadPorn = ""
-        Dim strRead1 As String
-        strRead1 = ""
+        Dim strActive As String
+        strActive = ""
 
-        strRead1 = ReadData("active", "other")
-        If strRead1 = "1" Then
+        strActive = ReadData("active", "other")
+        If strActive = "1" Then
             ' The "other" list is assigned without a leading "^". Every later language is appended
             ' after a "^".
             strReadPorn = ReadData("porn", "other")
         End If
 
-        strRead1 = ReadData("active", "english")
-        If strRead1 = "1" Then
+        strActive = ReadData("active", "english")
+        If strActive = "1" Then
             strReadPorn = strReadPorn & "^" & ReadData("porn", "english")
         End If
 
-        strRead1 = ReadData("active", "spanish")
-        If strRead1 = "1" Then
+        strActive = ReadData("active", "spanish")
+        If strActive = "1" Then
             strReadPorn = strReadPorn & "^" & ReadData("porn", "spanish")
         End If
 
-        strRead1 = ReadData("active", "portuguese")
-        If strRead1 = "1" Then
+        strActive = ReadData("active", "portuguese")
+        If strActive = "1" Then
             strReadPorn = strReadPorn & "^" & ReadData("porn", "portuguese")
         End If
 
-        strRead1 = ReadData("active", "italian")
-        If strRead1 = "1" Then
+        strActive = ReadData("active", "italian")
+        If strActive = "1" Then
             strReadPorn = strReadPorn & "^" & ReadData("porn", "italian")
         End If
 
-        strRead1 = ReadData("active", "french")
-        If strRead1 = "1" Then
+        strActive = ReadData("active", "french")
+        If strActive = "1" Then
             strReadPorn = strReadPorn & "^" & ReadData("porn", "french")
         End If
 
-        strRead1 = ReadData("active", "greek")
-        If strRead1 = "1" Then
+        strActive = ReadData("active", "greek")
+        If strActive = "1" Then
             strReadPorn = strReadPorn & "^" & ReadData("porn", "greek")
         End If
 
-        strRead1 = ReadData("active", "german")
-        If strRead1 = "1" Then
+        strActive = ReadData("active", "german")
+        If strActive = "1" Then
             strReadPorn = strReadPorn & "^" & ReadData("porn", "german")
         End If
 
-        strRead1 = ReadData("active", "chinese")
-        If strRead1 = "1" Then
+        strActive = ReadData("active", "chinese")
+        If strActive = "1" Then
             strReadPorn = strReadPorn & "^" & ReadData("porn", "chinese")
         End If
 
-        strRead1 = ReadData("active", "japanese")
-        If strRead1 = "1" Then
+        strActive = ReadData("active", "japanese")
+        If strActive = "1" Then
             strReadPorn = strReadPorn & "^" & ReadData("porn", "japanese")
         End If
 
-        strRead1 = ReadData("active", "turkish")
-        If strRead1 = "1" Then
+        strActive = ReadData("active", "turkish")
+        If strActive = "1" Then
             strReadPorn = strReadPorn & "^" & ReadData("porn", "turkish")
         End If
 
-        strRead1 = ReadData("active", "korean")
-        If strRead1 = "1" Then
+        strActive = ReadData("active", "korean")
+        If strActive = "1" Then
             strReadPorn = strReadPorn & "^" & ReadData("porn", "korean")
         End If
 
-        strRead1 = ReadData("active", "arabic")
-        If strRead1 = "1" Then
+        strActive = ReadData("active", "arabic")
+        If strActive = "1" Then
             strReadPorn = strReadPorn & "^" & ReadData("porn", "arabic")
         End If
 
@@ -470,26 +468,26 @@ Public Class clsReadXML
     ''' Adds the built-in Windows tools whose flag under "application" is "1".
     ''' </summary>
     Public Shared Sub GetWindowsSytemBlocking(ByRef oIMLockSettings As clsIMLockSettings)
-        Dim strRead1, strRead2, strRead3, strRead4 As String
-        strRead1 = ReadData("application", "st")
-        strRead2 = ReadData("application", "rg")
-        strRead3 = ReadData("application", "msc")
-        strRead4 = ReadData("application", "tm")
+        Dim strSolitaire, strRegedit, strMsconfig, strTaskmgr As String
+        strSolitaire = ReadData("application", "st")
+        strRegedit = ReadData("application", "rg")
+        strMsconfig = ReadData("application", "msc")
+        strTaskmgr = ReadData("application", "tm")
         ' An empty list gets a filler first entry, so each tool is appended after a "^". For
         ' example, with regedit on it becomes "zzzzzzzz^regedit.exe".
         If oIMLockSettings.EXEBlockString = "" Then
             oIMLockSettings.EXEBlockString = "zzzzzzzz"
         End If
-        If strRead1 = "1" Then
+        If strSolitaire = "1" Then
             oIMLockSettings.EXEBlockString = oIMLockSettings.EXEBlockString & "^sol.exe"
         End If
-        If strRead2 = "1" Then
+        If strRegedit = "1" Then
             oIMLockSettings.EXEBlockString = oIMLockSettings.EXEBlockString & "^regedit.exe"
         End If
-        If strRead3 = "1" Then
+        If strMsconfig = "1" Then
             oIMLockSettings.EXEBlockString = oIMLockSettings.EXEBlockString & "^msconfig.exe"
         End If
-        If strRead4 = "1" Then
+        If strTaskmgr = "1" Then
             oIMLockSettings.EXEBlockString = oIMLockSettings.EXEBlockString & "^taskmgr.exe"
         End If
     End Sub
@@ -541,9 +539,7 @@ Public Class clsReadXML
     ''' parameter is untyped, so any name is passed through as Object.
     ''' </summary>
     Public Shared Function QueryValue(ByVal strSetting) As String
-        Dim strRet As String
-        strRet = My.Computer.Registry.GetValue(GlobalSettings.regvalue, strSetting, Nothing)
-        Return strRet
+        Return My.Computer.Registry.GetValue(GlobalSettings.regvalue, strSetting, Nothing)
     End Function
 
     ''' <summary>
@@ -612,9 +608,7 @@ Public Class clsSettings
     ''' missing value.
     ''' </summary>
     Public Shared Function QueryValue(ByVal strSetting) As String
-        Dim strRet As String
-        strRet = My.Computer.Registry.GetValue(GlobalSettings.regvalue, strSetting, Nothing)
-        Return strRet
+        Return My.Computer.Registry.GetValue(GlobalSettings.regvalue, strSetting, Nothing)
     End Function
 
 End Class
