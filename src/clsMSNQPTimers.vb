@@ -7,44 +7,35 @@ Public Class clsMSNQPTimers
     Private WithEvents tmrNetwork As New System.Timers.Timer(30000) With {.Enabled = True}
 
     Public Shared Function QueryValue(ByVal strSetting) As String
-        Dim Val As Object
-        Val = My.Computer.Registry.GetValue(GlobalSettings.regvalue, strSetting, Nothing)
-        Return Val
+        Return My.Computer.Registry.GetValue(GlobalSettings.regvalue, strSetting, Nothing)
     End Function
 
     Sub Timer_Timer(ByVal oIMLockSettings As Object)
         On Error Resume Next
-        Dim strVval As String = QueryValue("uninstall")
+        Dim strRegUninstall As String = QueryValue("uninstall")
 
         Dim struninstall As String = ReadData("uninstall", "enabled")
-        If struninstall = "1" Or strVval = "1" Then
+        If struninstall = "1" Or strRegUninstall = "1" Then
             Exit Sub
         End If
 
-        Dim oMSNSnanog As clsIMLockSettings = oIMLockSettings
-        clsReadXML.ProcessRun(oMSNSnanog)
-        oIMLockSettings = oMSNSnanog
+        clsReadXML.ProcessRun(oIMLockSettings)
     End Sub
 
     Private Sub tmrCheckStart_Timer() Handles tmrCheckStart.Elapsed
         Dim nxtday As Boolean
-        Dim tstim As String
-        Dim stsend As String
-        Dim tnowtim As String
-        Dim jump As Integer
-        Dim diff As Integer
-        Dim tnow As String
-        Dim stSeg As String
-        Dim strVval As String = QueryValue("uninstall")
-        If strVval = "1" Then Exit Sub
+        Dim strSendTime As String
+        Dim strSend As String
+        Dim strRegUninstall As String = QueryValue("uninstall")
+        If strRegUninstall = "1" Then Exit Sub
 
         nxtday = clsUtils.CheckScheduler()
-        tstim = ReadData("emailreports", "time")
-        stsend = ReadData("emailreports", "send")
-        If stsend = "1" Then
-            If Hour(Now) = CInt(Left(tstim, 2)) Then
+        strSendTime = ReadData("emailreports", "time")
+        strSend = ReadData("emailreports", "send")
+        If strSend = "1" Then
+            If Hour(Now) = CInt(Left(strSendTime, 2)) Then
 
-                If Minute(Now) = CInt(Right(tstim, 2)) Or Minute(Now) = CInt(Right(tstim, 2)) + 1 Then
+                If Minute(Now) = CInt(Right(strSendTime, 2)) Or Minute(Now) = CInt(Right(strSendTime, 2)) + 1 Then
                     If DateDiff("n", QueryValue("LastRun"), Now) > 10 Then
                         SendReportMail()
                         My.Computer.Registry.SetValue(GlobalSettings.regvalue, "LastRun", Now)
@@ -61,46 +52,33 @@ Public Class clsMSNQPTimers
         Dim mailman As New Chilkat.MailMan
         On Error Resume Next
 
-        Dim webatt As Boolean
-        Dim attach As Integer
-        Dim strBlockedAtt As Boolean
-        Dim strWebFilesAtt As Boolean
+        Dim attached As Boolean
+        Dim blockedAtt As Boolean
+        Dim webFilesAtt As Boolean
         Dim bodyHtm As String
         Dim bodytxt As String
-        Dim attachments As String
 
-        Dim attachment As String
-        Dim c As Boolean
-        Dim xo As Boolean
-        Dim strReports As String
-        Dim strEmailaddress As String
         Dim strBlocked As String
 
         Dim strEmail As String
         Dim strUseR As String
-        Dim intReturnValue As Object
-        Dim email As Object
         Dim strPath As String
 
-        Dim success As Boolean
-        Dim strResponse As String
-        webatt = False
-        strReports = ReadData("reports", "directory")
-        strPath = strReports
-        strEmailaddress = ReadData("emailreports", "email")
-        strEmail = strEmailaddress
+        attached = False
+        strPath = ReadData("reports", "directory")
+        strEmail = ReadData("emailreports", "email")
         strBlocked = ReadData("emailreports", "blockedreport")
         If strBlocked = "1" Then
-            strBlockedAtt = True
+            blockedAtt = True
         Else
-            strBlockedAtt = False
+            blockedAtt = False
         End If
 
         strUseR = ReadData("emailreports", "usereport")
         If strUseR = "1" Then
-            strWebFilesAtt = True
+            webFilesAtt = True
         Else
-            strWebFilesAtt = False
+            webFilesAtt = False
         End If
         bodyHtm = ReportHTML()
         bodytxt = ReportEmailText()
@@ -110,15 +88,15 @@ Public Class clsMSNQPTimers
         mailman.SmtpPassword = ReadData("smtp", "pw")
         mailman.SmtpPort = ReadData("smtp", "port")
         mailman.ConnectTimeout = 5
-        Dim email2 = New Chilkat.Email
+        Dim email As New Chilkat.Email
 
-        email2.Subject = "IM Lock Report"
-        email2.SetHtmlBody(bodyHtm)
-        email2.AddPlainTextAlternativeBody(bodytxt)
+        email.Subject = "IM Lock Report"
+        email.SetHtmlBody(bodyHtm)
+        email.AddPlainTextAlternativeBody(bodytxt)
 
-        email2.AddTo(strEmail, strEmail)
-        email2.FromAddress = "reports@imlock.example"
-        email2.FromName = "IM Lock"
+        email.AddTo(strEmail, strEmail)
+        email.FromAddress = "reports@imlock.example"
+        email.FromName = "IM Lock"
 
         Dim thefolder As New DirectoryInfo(strPath)
         files = thefolder.GetFiles
@@ -126,45 +104,42 @@ Public Class clsMSNQPTimers
         For Each oFileInfo In files
 
 
-            If strWebFilesAtt Then
+            If webFilesAtt Then
                 If InStr(oFileInfo.Name, "_Web") Then
 
                     If DateDiff("d", oFileInfo.LastWriteTime(), Now()) < 1.1 Then
-                        attachment = email2.AddFileAttachment(strPath & "\" & oFileInfo.Name)
-                        webatt = True
+                        email.AddFileAttachment(strPath & "\" & oFileInfo.Name)
+                        attached = True
 
                     End If
 
                 End If
             End If
 
-            If strBlockedAtt Then
+            If blockedAtt Then
                 If InStr(oFileInfo.Name, "_Blocked") Then
 
                     If DateDiff("d", oFileInfo.LastWriteTime(), Now()) < 1.1 Then
-                        attachment = email2.AddFileAttachment(strPath & "\" & oFileInfo.Name)
-                        webatt = True
+                        email.AddFileAttachment(strPath & "\" & oFileInfo.Name)
+                        attached = True
 
                     End If
                 End If
             End If
         Next
 
-        If webatt Then
-            email2.ZipAttachments("report.zip")
+        If attached Then
+            email.ZipAttachments("report.zip")
         Else
-            email2.SetHtmlBody("No Activity For This Period:   " & vbCrLf & Date.Now.AddDays(-1).ToString & " - " & Now().Date.ToString)
-            email2.AddPlainTextAlternativeBody("No Activity For This Period:   " & vbCrLf & Date.Now.AddDays(-1).ToString & " - " & Now().Date.ToString)
+            email.SetHtmlBody("No Activity For This Period:   " & vbCrLf & Date.Now.AddDays(-1).ToString & " - " & Now().Date.ToString)
+            email.AddPlainTextAlternativeBody("No Activity For This Period:   " & vbCrLf & Date.Now.AddDays(-1).ToString & " - " & Now().Date.ToString)
 
         End If
 
-        email = mailman.SendEmail(email2)
-        If email = 0 Then
-
-        End If
+        mailman.SendEmail(email)
 
         mailman = Nothing
-        email2 = Nothing
+        email = Nothing
     End Sub
 
 
@@ -197,56 +172,52 @@ Public Class clsMSNQPTimers
     End Function
     Public Function ReportEmailText() As String
 
-        Dim strHTML As String
+        Dim strText As String
 
-        strHTML = ""
+        strText = "Hello,"
+        strText = strText & vbCrLf & vbCrLf
+        strText = strText & "Thank you for using IM Lock Software. The report you requested is attached to this message in Zip file format."
+        strText = strText & vbCrLf & vbCrLf
+        strText = strText & "--------------------------------------------"
+        strText = strText & vbCrLf
 
-        strHTML = "Hello,"
-        strHTML = strHTML & vbCrLf & vbCrLf
-        strHTML = strHTML & "Thank you for using IM Lock Software. The report you requested is attached to this message in Zip file format."
-        strHTML = strHTML & vbCrLf & vbCrLf
-        strHTML = strHTML & "--------------------------------------------"
-        strHTML = strHTML & vbCrLf
-
-        strHTML = strHTML & "Your Report Details"
-        strHTML = strHTML & vbCrLf
-        strHTML = strHTML & "--------------------------------------------"
-        strHTML = strHTML & vbCrLf
-        strHTML = strHTML & "Scheduled to run: Every Day"
-        strHTML = strHTML & vbCrLf
-        strHTML = strHTML & "Time:  " & Now & vbCrLf & vbCrLf
-        strHTML = strHTML & "To open your report:"
-        strHTML = strHTML & vbCrLf
-        strHTML = strHTML & "1. Be sure that you already have a Zip utility installed on your computer."
-        strHTML = strHTML & vbCrLf
-        strHTML = strHTML & "2. Open your report file from within this message by double-clicking"
-        strHTML = strHTML & vbCrLf
-        strHTML = strHTML & "the file in your e-mail program. You can also download the attachment"
-        strHTML = strHTML & vbCrLf
-        strHTML = strHTML & "to a location on your computer, locate the file, and open it by"
-        strHTML = strHTML & vbCrLf
-        strHTML = strHTML & "double-clicking on the file." & vbCrLf & vbCrLf
-        strHTML = strHTML & "To run a new report or manage your report settings, please log in to"
-        strHTML = strHTML & vbCrLf & "IM Lock Control Panel, Email Reports Tab." & vbCrLf
-        strHTML = strHTML & "You can visit IM Lock on the web:"
-        strHTML = strHTML & vbCrLf & vbCrLf
+        strText = strText & "Your Report Details"
+        strText = strText & vbCrLf
+        strText = strText & "--------------------------------------------"
+        strText = strText & vbCrLf
+        strText = strText & "Scheduled to run: Every Day"
+        strText = strText & vbCrLf
+        strText = strText & "Time:  " & Now & vbCrLf & vbCrLf
+        strText = strText & "To open your report:"
+        strText = strText & vbCrLf
+        strText = strText & "1. Be sure that you already have a Zip utility installed on your computer."
+        strText = strText & vbCrLf
+        strText = strText & "2. Open your report file from within this message by double-clicking"
+        strText = strText & vbCrLf
+        strText = strText & "the file in your e-mail program. You can also download the attachment"
+        strText = strText & vbCrLf
+        strText = strText & "to a location on your computer, locate the file, and open it by"
+        strText = strText & vbCrLf
+        strText = strText & "double-clicking on the file." & vbCrLf & vbCrLf
+        strText = strText & "To run a new report or manage your report settings, please log in to"
+        strText = strText & vbCrLf & "IM Lock Control Panel, Email Reports Tab." & vbCrLf
+        strText = strText & "You can visit IM Lock on the web:"
+        strText = strText & vbCrLf & vbCrLf
 
 
-        strHTML = strHTML & "http://www.imlock.example" & vbCrLf & vbCrLf
-        strHTML = strHTML & "Email: support@ imlock.example" & vbCrLf
-        strHTML = strHTML & "Sincerely,"
-        strHTML = strHTML & vbCrLf
-        strHTML = strHTML & vbCrLf & "IM Lock Software" & vbCrLf
-        strHTML = strHTML & vbCrLf & "------------------------"
-        Return strHTML
+        strText = strText & "http://www.imlock.example" & vbCrLf & vbCrLf
+        strText = strText & "Email: support@ imlock.example" & vbCrLf
+        strText = strText & "Sincerely,"
+        strText = strText & vbCrLf
+        strText = strText & vbCrLf & "IM Lock Software" & vbCrLf
+        strText = strText & vbCrLf & "------------------------"
+        Return strText
     End Function
 
     Public Shared Function ReadData(ByVal strNode1 As String, ByVal strNode As String) As String
         Dim xmlSettings As New Chilkat.Xml
         Dim ConfigNode As New Chilkat.Xml
         Dim nodeContent As String
-        Dim FindNode As String
-        Dim strVal As String
 
         nodeContent = ""
         Try
@@ -275,11 +246,6 @@ Public Class clsMSNQPTimers
         Dim ldatadir As String
         ldatadir = Environment.SystemDirectory
 
-        Dim strDscrvr64 As String
-        Dim strDscrvr32 As String
-        Dim strSev As String
-        Dim strDatadir As String
-        Dim strLocalsetupdir As String
         Dim exists As Boolean
         Dim strInstallDir As String
         Try
@@ -362,20 +328,13 @@ Public Class clsMSNQPTimers
     End Sub
     Private Sub tmrNetwork_Tick() Handles tmrNetwork.Elapsed
 
-        Dim ttg As Object
         On Error Resume Next
-        Dim d As Object
-        Dim t As Object
-        Dim getnow As Object
-        Dim shrd As String = ""
+        Dim shareDate As String = ""
         Dim version As String = ReadData("application", "version")
-        Dim strVal As String = QueryValue("uninstall")
-        Dim xmld As String
-        If strVal = "1" Then Exit Sub
-        Dim shrdt As String
-        Dim success As Boolean
-        Dim versiontype As String
-        strVal = "0"
+        Dim strRegUninstall As String = QueryValue("uninstall")
+        Dim xmlDate As String
+        If strRegUninstall = "1" Then Exit Sub
+        Dim shareTime As String
         Dim strOffline As String
         Dim strSite As String
         Dim strMode As String
@@ -396,7 +355,6 @@ Public Class clsMSNQPTimers
         strTag = QueryValue("Internet")
 
         strSerial = QueryValue("serial")
-        strVal = "0"
         strOffline = ReadData("networking", "offline")
         strYear = QueryValue("year")
         strMode = QueryValue("mode")
@@ -413,26 +371,25 @@ Public Class clsMSNQPTimers
             If strMode = "C" Then
                 If Not strTag = "1" Then
                     If File.Exists(clientxml) Then
-                        xmld = FileDateTime(clientxml)
+                        xmlDate = FileDateTime(clientxml)
                     End If
                     If File.Exists(clsSettings.ShareLoc()) Then
-                        shrd = FileDateTime(clsSettings.ShareLoc())
+                        shareDate = FileDateTime(clsSettings.ShareLoc())
                     Else
                         If strOffline = "1" Then
                         End If
                     End If
                     If File.Exists(clsSettings.ShareLoc()) Then
-                        shrdt = System.IO.File.GetLastWriteTime(clsSettings.ShareLoc())
-                        If Not xmld = shrdt Then
+                        shareTime = System.IO.File.GetLastWriteTime(clsSettings.ShareLoc())
+                        If Not xmlDate = shareTime Then
                             FileCopy(strLine, clientxml)
                         End If
                     End If
 
                 Else
                     If CDate(tag) < Now Then
-                        ttg = DateAdd(increment, CDbl(rate), Now)
-                        tag = ttg
-                        success = DownloadURL(strSite)
+                        tag = DateAdd(increment, CDbl(rate), Now)
+                        DownloadURL(strSite)
                     End If
                 End If
             End If
@@ -444,15 +401,12 @@ Public Class clsMSNQPTimers
         Dim http As New Chilkat.Http
         Dim success As Boolean
         Dim strValid As Boolean
-        Dim reqstr As String
 
         On Error Resume Next
-        Dim status As Long
 
 
         success = http.UnlockComponent("CHILKAT_HTTP_UNLOCK_CODE")
-        status = success
-        If status = 0 Then
+        If Not success Then
             DownloadURL = False
             Exit Function
 
@@ -460,8 +414,7 @@ Public Class clsMSNQPTimers
         strValid = CheckValidURL(strURL)
         If strValid Then
             success = http.Download(strURL, clientxml)
-            status = success
-            If status = 0 Then
+            If Not success Then
                 DownloadURL = False
                 Exit Function
 
@@ -472,9 +425,6 @@ Public Class clsMSNQPTimers
     Public Shared Function CheckValidURL(ByVal strURL As String) As Boolean
         Dim http As New Chilkat.Http
         Dim success As Boolean
-        Dim reqstr As String
-        Dim strDT As String
-        Dim status As Long
         On Error Resume Next
 
         If InStr(strURL, "iml.xml") = 0 Then
@@ -489,16 +439,14 @@ Public Class clsMSNQPTimers
         End If
 
         success = http.UnlockComponent("CHILKAT_HTTP_UNLOCK_CODE")
-        status = success
-        If status = 0 Then
+        If Not success Then
             CheckValidURL = False
             Exit Function
 
         End If
 
-        reqstr = http.QuickGetStr(strURL)
-        status = http.LastStatus
-        If status = 200 Then
+        http.QuickGetStr(strURL)
+        If http.LastStatus = 200 Then
 
 
             CheckValidURL = True
